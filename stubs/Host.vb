@@ -26,22 +26,21 @@ Module Host
             Console.Write(vbLf & "Command: ")
             Dim name As String = Console.ReadLine()?.Trim()
             Dim method As MethodInfo = Nothing
-            If name Is Nothing Then
-                Exit Do
-            ElseIf name = "" Then
-            ElseIf Not commands.TryGetValue(name, method) Then
+            If name Is Nothing Then Exit Do
+            If name = "" Then Continue Do
+            If Not commands.TryGetValue(name, method) Then
                 Console.Write("Unknown command """ & name.ToUpper() & """.")
-            Else
-                Try
-                    ' One instance of each command class runs its commands.
-                    If Not instances.ContainsKey(method.DeclaringType) Then
-                        instances(method.DeclaringType) = Activator.CreateInstance(method.DeclaringType)
-                    End If
-                    method.Invoke(instances(method.DeclaringType), Nothing)
-                Catch ex As TargetInvocationException
-                    Console.Write(ex.InnerException.GetType().FullName & ": " & ex.InnerException.Message)
-                End Try
+                Continue Do
             End If
+            Try
+                ' One instance of each command class runs its commands.
+                If Not instances.ContainsKey(method.DeclaringType) Then
+                    instances(method.DeclaringType) = Activator.CreateInstance(method.DeclaringType)
+                End If
+                method.Invoke(instances(method.DeclaringType), Nothing)
+            Catch ex As TargetInvocationException
+                Console.Write(ex.InnerException.GetType().FullName & ": " & ex.InnerException.Message)
+            End Try
         Loop
         Console.WriteLine()
         HostApplicationServices.WorkingDatabase.SaveAs(args(0))
