@@ -173,8 +173,8 @@ Public Class Commands
         Dim ed As Editor = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor
         Dim plineId As ObjectId
         '-Prompt User to Select a Polyline
-        Dim entId As New PromptEntityOptions(vbCrLf & "Select a Polyline : ")
-        Dim entR As PromptEntityResult = ed.GetEntity(entId)
+        Dim entOpts As New PromptEntityOptions(vbCrLf & "Select a Polyline : ")
+        Dim entR As PromptEntityResult = ed.GetEntity(entOpts)
         If entR.Status <> PromptStatus.OK Then
             ed.WriteMessage("Exiting! Try Again !")
             Exit Sub

@@ -101,9 +101,9 @@ Public Class Commands
 
             Dim aln As AECC.Land.AeccAlignment = Nothing
 
-            Dim ptOpts As PromptEntityOptions = _
+            Dim entOpts As PromptEntityOptions = _
                                        New PromptEntityOptions(vbNewLine + "Select a Polyline : ")
-            Dim res As PromptEntityResult = ed.GetEntity(ptOpts)
+            Dim res As PromptEntityResult = ed.GetEntity(entOpts)
             If Not res.Status = PromptStatus.OK Then
                 ed.WriteMessage("Exiting! Try Again !")
                 Exit Sub
