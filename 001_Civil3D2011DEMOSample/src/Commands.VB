@@ -41,7 +41,7 @@ Public Class Commands
             ed.WriteMessage(vbCrLf + "This Civil 3D DWG has " + siteIdCol.Count.ToString() + "  Sites")
             ed.WriteMessage(vbCrLf + "This Civil 3D DWG has " + alignmentsIdCol.Count.ToString() + "  Alignments")
         Catch Ex As Autodesk.AutoCAD.Runtime.Exception
-            ed.WriteMessage("Exception Message is  : " + Ex.Message.ToString())
+            ed.WriteMessage("Exception Message is  : " + Ex.Message)
         End Try
     End Sub
 
@@ -72,7 +72,7 @@ Public Class Commands
             End If
             ocmTransaction.Commit()
         Catch Ex As Autodesk.AutoCAD.Runtime.Exception
-            ed.WriteMessage("Exception Message is  : " + Ex.Message.ToString())
+            ed.WriteMessage("Exception Message is  : " + Ex.Message)
         Finally
             ocmTransaction.Dispose()
         End Try
@@ -97,7 +97,7 @@ Public Class Commands
             FeatureAlignmentSettings.CriteriaBasedDesignOptions.DesignSpeed.Value.ToString())
             ocmTransaction.Commit()
         Catch Ex As Autodesk.AutoCAD.Runtime.Exception
-            ed.WriteMessage("Exception Message is  : " + Ex.Message.ToString())
+            ed.WriteMessage("Exception Message is  : " + Ex.Message)
         Finally
             ocmTransaction.Dispose()
         End Try
@@ -121,7 +121,7 @@ Public Class Commands
                 '-> Check if Style Already Exists in the DWG :
                 templateStyleId = doc.Styles.AlignmentStyles(defaultStName)
                 If templateStyleId.IsValid Then
-                    MsgBox("Style : " & defaultStName.ToString() & " Already exists in thsi Dwg !")
+                    MsgBox("Style : " & defaultStName & " Already exists in thsi Dwg !")
                     Exit Sub
                 End If
             Catch
@@ -157,7 +157,7 @@ Public Class Commands
             '-->commit changes
             ocmTransaction.Commit()
         Catch Ex As Autodesk.AutoCAD.Runtime.Exception
-            ed.WriteMessage("Exception Message is  : " + Ex.Message.ToString())
+            ed.WriteMessage("Exception Message is  : " + Ex.Message)
         Finally
             ocmTransaction.Dispose()
         End Try
@@ -193,7 +193,7 @@ Public Class Commands
             "Design Style", "All Labels")
             ocmTransaction.Commit()
         Catch Ex As Autodesk.AutoCAD.Runtime.Exception
-            ed.WriteMessage("Exception Message is  : " + Ex.Message.ToString())
+            ed.WriteMessage("Exception Message is  : " + Ex.Message)
         Finally
             ocmTransaction.Dispose()
         End Try
